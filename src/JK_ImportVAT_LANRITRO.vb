@@ -317,8 +317,8 @@ Public Module JK_ImportVAT_LANRITRO
                         End If
 
                         d = d.Replace("?", "")
-                        d = d.Replace("", "")
-                        d = d.Replace("", "")
+                        d = d.Replace(ChrW(&HFEFF), "")
+                        d = d.Replace(ChrW(&H200B), "")
 
                         oStrmWrtr.WriteLine(d)
                         oStrmWrtr.Flush()
@@ -361,9 +361,9 @@ Public Module JK_ImportVAT_LANRITRO
                     End If
 
                     If IsDBNull(_DataRow("c_nip")) = False Then
-                        _DataRow("c_nip") = _DataRow("c_nip").Replace("", "")
-                        _DataRow("c_nip") = _DataRow("c_nip").Replace("", "")
-                        _DataRow("c_nip") = _DataRow("c_nip").Replace("", "")
+                        _DataRow("c_nip") = _DataRow("c_nip").Replace(ChrW(&HFEFF), "")
+                        _DataRow("c_nip") = _DataRow("c_nip").Replace(ChrW(&H200B), "")
+                        _DataRow("c_nip") = _DataRow("c_nip").Replace(ChrW(&HA0), "")
 
                         _DataRow("c_nip") = _DataRow("c_nip").Replace(ChrW(3) & ChrW(3) & "VAT Reg No" & ChrW(3), "")
 
@@ -440,9 +440,9 @@ Public Module JK_ImportVAT_LANRITRO
                         _DataRow("c_nip") = _DataRow("c_nip").ToString.Replace("\N", "").Trim
 
                         _DataRow("c_nip") = _DataRow("c_nip").ToString.Replace("POL-NIP" & ChrW(3) & "NIP" & ChrW(3) & "PL", "").Trim
-                        _DataRow("c_nip") = _DataRow("c_nip").ToString.Replace("", "")
-                        _DataRow("c_nip") = _DataRow("c_nip").ToString.Replace("", "")
-                        _DataRow("c_nip") = _DataRow("c_nip").ToString.Replace("", "")
+                        _DataRow("c_nip") = _DataRow("c_nip").ToString.Replace(ChrW(&HFEFF), "")
+                        _DataRow("c_nip") = _DataRow("c_nip").ToString.Replace(ChrW(&H200B), "")
+                        _DataRow("c_nip") = _DataRow("c_nip").ToString.Replace(ChrW(&HA0), "")
 
                         _DataRow("c_nip") = _DataRow("c_nip").ToString.Replace(ChrW(3) & ChrW(3) & "VAT Reg No" & ChrW(3), "")
 
