@@ -63,11 +63,11 @@ Public Module Pomocnik
         Application.DoEvents()
     End Function
 
-    ' Answers the next modal window (the file dialog, a message) once it shows.
-    Public Sub Po_Otwarciu(_Odpowiedz As Action(Of Form))
+    ' Answers the modal window with this title (the file dialog, a message) once it shows.
+    Public Sub Po_Otwarciu(_Tytul As String, _Odpowiedz As Action(Of Form))
         Dim _Zegar As New Windows.Forms.Timer With {.Interval = 100}
         AddHandler _Zegar.Tick, Sub()
-                                    Dim _Okno As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Modal)
+                                    Dim _Okno As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Modal AndAlso f.Text = _Tytul)
                                     If _Okno Is Nothing Then Exit Sub
                                     _Zegar.Dispose()
                                     _Odpowiedz(_Okno)
@@ -77,7 +77,7 @@ Public Module Pomocnik
 
     ' Picks the file in the file dialog; Nothing cancels the dialog.
     Public Sub Wybierz_Plik(_Plik As String)
-        Po_Otwarciu(Sub(_Okno)
+        Po_Otwarciu("Open", Sub(_Okno)
                         If _Plik IsNot Nothing Then Kontrolki(_Okno).OfType(Of ComboBox).First(Function(c) c.Text.StartsWith("*.")).Text = _Plik
                         Kontrolki(_Okno).OfType(Of Button).First(Function(b) b.Text = If(_Plik Is Nothing, "Cancel", "Open")).PerformClick()
                     End Sub)
