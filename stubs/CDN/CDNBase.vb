@@ -96,7 +96,7 @@ Namespace CDNBase
 
         Friend Function Nowy(_Typ As Type) As Object
             Nowy = Activator.CreateInstance(_Typ)
-            If TypeOf Nowy Is CDNRVAT.VAT Then Nowy.Sesja = Me
+            If TypeOf Nowy Is CDNRVAT.VAT Then CType(Nowy, CDNRVAT.VAT).Sesja = Me
             Nowe.Add(Nowy)
         End Function
 
