@@ -25,7 +25,7 @@ End Class
 
 Public Module Form_Pusta_Module
 
-    Public Sub TSL_Status_Ustaw_IkoneTekst(_Form As Form_Pusta, _Ikona As Image, _Tekst As String, _Pogrubienie As Boolean, _Odswiez As Boolean)
+    Public Sub TSL_Status_Ustaw_IkoneTekst(_Form As Form_Pusta, _Ikona As Image, _Tekst As String, _Opcja As Boolean, _Opcja2 As Boolean)
         _Form.TSL_Status.Image = _Ikona
         _Form.TSL_Status.Text = _Tekst
     End Sub

@@ -17,7 +17,7 @@ Public Module Module_Form_Status
 
     ' Adds a line: the prefix #C marks an error, #P a warning whose "|" starts its second line, #S
     ' a detail; the prefix is not shown.
-    Public Sub Form_Status_Dodaj_Opis(_Opis As String, _Pogrubienie As Boolean, _Klucz As String, _Ukryj As Boolean, _Zapisz As Boolean)
+    Public Sub Form_Status_Dodaj_Opis(_Opis As String, _Opcja As Boolean, _Klucz As String, _Opcja2 As Boolean, _Opcja3 As Boolean)
         If _Form_Status Is Nothing OrElse _Form_Status.IsDisposed Then _Form_Status = New Form_Status
         Dim _Kolor As Color = Color.Black
         Dim _Linie As String() = {_Opis}

@@ -43,7 +43,7 @@ Public Module Module_Form_StatusTree
     Private ReadOnly _Ostatnie As New Dictionary(Of _TN_Poziom, TreeNode)
 
     ' Adds a node: at the top for the level Start, else under the last node of the parent level.
-    Public Sub Form_StatusTree_Opis_AddNew(_Status As _TN_Status, _Opis As String, _Poziom As _TN_Poziom, _Indeks As Integer, _Obraz As _TN_Image, _Rozwin As Boolean, Tlo As _Tlo, _Poziom_Nadrzedny As _TN_Poziom)
+    Public Sub Form_StatusTree_Opis_AddNew(_Status As _TN_Status, _Opis As String, _Poziom As _TN_Poziom, _Indeks As Integer, _Obraz As _TN_Image, _Opcja As Boolean, Tlo As _Tlo, _Poziom_Nadrzedny As _TN_Poziom)
         If _Form_StatusTree Is Nothing OrElse _Form_StatusTree.IsDisposed Then
             _Form_StatusTree = New Form_StatusTree
             _Ostatnie.Clear()
@@ -65,9 +65,9 @@ Public Module Module_Form_StatusTree
     End Sub
 
     ' Changes the last node of the level; its text stays where _Opis is Nothing.
-    Public Sub Form_StatusTree_Opis_Zmien(_Status As _TN_Status, _Opis As String, _Poziom As _TN_Poziom, _Indeks As Integer, _Obraz As _TN_Image, _Rozwin As Boolean, Tlo As _Tlo)
+    Public Sub Form_StatusTree_Opis_Zmien(_Status As _TN_Status, _Opis As String, _Poziom As _TN_Poziom, _Indeks As Integer, _Obraz As _TN_Image, _Opcja As Boolean, Tlo As _Tlo)
         Dim _Wezel As TreeNode = Nothing
-        If Not _Ostatnie.TryGetValue(_Poziom, _Wezel) Then Exit Sub
+        If _Form_StatusTree Is Nothing OrElse _Form_StatusTree.IsDisposed OrElse Not _Ostatnie.TryGetValue(_Poziom, _Wezel) Then Exit Sub
         If _Opis IsNot Nothing Then _Wezel.Text = _Opis
         Ustaw(_Wezel, _Status, _Obraz, Tlo)
     End Sub

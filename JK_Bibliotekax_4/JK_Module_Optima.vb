@@ -5,7 +5,7 @@ Public Module JK_Module_Optima
 
     ' Logs in to the company chosen in the combo as the operator kept in the settings; where that
     ' fails, the status list tells why.
-    Public Function JK_CDN_Logowanie_OPT(_Moduly As String, _Combo As ComboBox, _Aplikacja As CDNBase.Application, ByRef _Login As Object, _Pokaz_Komunikat As Boolean, _Parametry As Object, _Ukryj As Boolean) As Boolean
+    Public Function JK_CDN_Logowanie_OPT(_Moduly As String, _Combo As ComboBox, _Aplikacja As CDNBase.Application, ByRef _Login As Object, _Opcja As Boolean, _Parametry As Object, _Opcja2 As Boolean) As Boolean
         Try
             _Login = _Aplikacja.Login(Rejestr_Odczytaj("Operator", "ADMIN"), "", _Combo.Text)
             JK_OPT_Login = _Login
@@ -17,7 +17,7 @@ Public Module JK_Module_Optima
         End Try
     End Function
 
-    Public Sub Wylogowanie(_Form As Object, _Pokaz_Komunikat As Boolean)
+    Public Sub Wylogowanie(_Form As Object, _Opcja As Boolean)
         If JK_OPT_Login IsNot Nothing Then JK_OPT_Login.Wyloguj()
         JK_OPT_Login = Nothing
         JK_OPT_Sesja = Nothing

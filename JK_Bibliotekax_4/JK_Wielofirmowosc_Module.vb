@@ -2,7 +2,7 @@ Public Module JK_Wielofirmowosc_Module
 
     ' Fills the form's ComboBox_Bazy_Wielofirmowosc with the accounting system's companies and
     ' selects the first.
-    Public Sub JK_OPT_Wielofirmowosc(_Form As Object, _Tylko_Biezaca As Boolean)
+    Public Sub JK_OPT_Wielofirmowosc(_Form As Object, _Opcja As Boolean)
         Try
             Dim _Combo As ComboBox = _Form.ComboBox_Bazy_Wielofirmowosc
             _Combo.Items.Clear()
