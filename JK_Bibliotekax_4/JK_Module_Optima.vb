@@ -25,7 +25,7 @@ Public Module JK_Module_Optima
     End Sub
 
     ' Puts the row's contractor on the entry and returns it: where _Nieokreslony, !NIEOKREŚLONY!
-    ' (ID 1) with the row's name and address on the entry itself, else a contractor added to the
+    ' (ID 1) with the row's name, address and NIP on the entry itself, else a contractor added to the
     ' session from the row, with only the additional address where _Tylko_Adres_Dodatkowy.
     Public Function JK_OPT_Dodaj_KNT_dla_VAT(_Login As Object, _Sesja As Object, _Vat As CDNRVAT.VAT, _Nieokreslony As Boolean, _Tylko_Adres_Dodatkowy As Boolean, _Adres_Dodatkowy As String, _Kod As String, _Nip As String, _Nazwa As String, _Kod_Pocztowy As String, _Miasto As String, _Ulica As String, _Telefon As String, _Email As String, _Kraj As String) As CDNHeal.Kontrahent
         Dim _Knt As CDNHeal.Kontrahent
@@ -54,7 +54,7 @@ Public Module JK_Module_Optima
         _Vat.PodmiotTyp = _Knt.PodmiotTyp
         _Vat.PodID = _Knt.ID
         _Vat.Podmiot = _Knt
-        _Vat.NipE = _Knt.NipE
+        _Vat.NipE = If(_Nieokreslony, _Nip, _Knt.NipE)
         Return _Knt
     End Function
 End Module

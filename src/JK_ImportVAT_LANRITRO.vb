@@ -114,7 +114,7 @@ Public Module JK_ImportVAT_LANRITRO
                             JK_OPT_Vat.Podmiot = JK_OPT_Knt
                             JK_OPT_Vat.NipE = JK_OPT_Knt.NipE
                         Catch ex As Exception
-                            JK_OPT_Knt = JK_OPT_Dodaj_KNT_dla_VAT(JK_OPT_Login, JK_OPT_Sesja, JK_OPT_Vat, False, _Czy_Adres_Dodatkowy_Knt, _Adres_Dodatkowy, _Nip, _Nip, _Skrot, _kod_pocztowy, _miasto, _Ulica, "", "", "Polska")
+                            JK_OPT_Knt = JK_OPT_Dodaj_KNT_dla_VAT(JK_OPT_Login, JK_OPT_Sesja, JK_OPT_Vat, Form1.RadioButton_Nieokreslony.Checked, _Czy_Adres_Dodatkowy_Knt, _Adres_Dodatkowy, _Nip, _Nip, _Skrot, _kod_pocztowy, _miasto, _Ulica, "", "", "Polska")
                         End Try
                     Else
                         Module_Form_Status.Form_Status_Dodaj_Opis("#PBłąd dodawania kontrahenta (brak NIP-u): " & _Skrot.Trim & "|Użyję kontrahenta: !NIEOKREŚLONY!", False, "", False, False)

@@ -79,6 +79,15 @@ Public Class Test_Import
     End Sub
 
     <Fact>
+    Public Sub Z_wyborem_NIEOKRESLONY_nieznany_NIP_idzie_na_NIEOKRESLONY_bez_nowego_kontrahenta()
+        Dim _Firma As String = Importuj(False, 1, Sub() Global.My.MyProject.Forms.Form1.RadioButton_Nieokreslony.Checked = True)
+        Dim _FV2 As DataRow = Zapis(_Firma, "FV/2/2024")
+        Assert.Equal({"1", "Nowa Firma", "5260250274"}, {_FV2("VaN_PodID"), _FV2("VaN_Nazwa1"), _FV2("VaN_NipE")})
+        Assert.Equal(2, Zapisane(_Firma, "Kontrahenci").Length)
+        Assert.Equal("2", Zapis(_Firma, "FV/1/2024")("VaN_PodID"))
+    End Sub
+
+    <Fact>
     Public Sub Nieudane_logowanie_nie_zapisuje_niczego_i_mowi_dlaczego()
         Dim _Firma As String = Importuj(False, 1, Sub() File.Move(Nowa_Firma(), Path.Combine(Path.GetTempPath, Path.GetRandomFileName)))
         Assert.True(_Import_Wlaczony)
