@@ -201,8 +201,8 @@ Public Module JK_ImportVAT_LANRITRO
             Module_Form_Status.Form_Status_Dodaj_Opis("Grupowanie zapisów bez NIP do jednego zapisu VAT", False, "", False, False)
             Module_Form_StatusTree.Form_StatusTree_Opis_AddNew(_TN_Status.OK, "Grupowanie zapisów bez NIP do jednego zapisu VAT", _TN_Poziom.Start, -1, _TN_Image.Info, False, _Tlo.Brak, _TN_Poziom.Start)
 
-            Dim _zapisy As Double = 0
-            Dim _zapisy_Vat As Double = 0
+            Dim _zapisy As New Dictionary(Of Double, Double)
+            Dim _zapisy_Vat As New Dictionary(Of Double, Double)
 
             For Each _DataRow As DataRow In _liczba_dokumentow
 
@@ -212,12 +212,24 @@ Public Module JK_ImportVAT_LANRITRO
                 Form_Pusta_Module.TSL_Status_Ustaw_IkoneTekst(Form1, My.Resources.Resources.STOPY_16x16, "(" & licznik & " z " & _Max_Row & ") Sumuję zapisy VAT (dokument: " & _DataRow("invoice_number") & ")" & vbNewLine & " dla kontrahenta: " & IIf(JK_Null(_DataRow("biz_name"), "").ToString.Trim = "", "Paragon", JK_Null(_DataRow("biz_name"), "")), False, False)
                 My.Application.DoEvents()
 
-                _zapisy += CDbl(IIf((_DataRow("net_value") & "").ToString.Replace(".", ",").Trim = "", 0, (_DataRow("net_value") & "").ToString.Replace(".", ",").Trim))
-                _zapisy_Vat += CDbl(IIf((_DataRow("vat_value") & "").ToString.Replace(".", ",").Trim = "", 0, (_DataRow("vat_value") & "").ToString.Replace(".", ",").Trim))
+                Try
+                    Dim _Stawka As Double = CDbl(IIf((_DataRow("vat_rate") & "").ToString.Replace(".", ",").Trim = "", 0, (_DataRow("vat_rate") & "").ToString.Replace(".", ",").Trim)) * 100
+                    Dim _Netto As Double = CDbl(IIf((_DataRow("net_value") & "").ToString.Replace(".", ",").Trim = "", 0, (_DataRow("net_value") & "").ToString.Replace(".", ",").Trim))
+                    Dim _Vat As Double = CDbl(IIf((_DataRow("vat_value") & "").ToString.Replace(".", ",").Trim = "", 0, (_DataRow("vat_value") & "").ToString.Replace(".", ",").Trim))
+                    If _zapisy.ContainsKey(_Stawka) = False Then
+                        _zapisy.Add(_Stawka, 0)
+                        _zapisy_Vat.Add(_Stawka, 0)
+                    End If
+                    _zapisy(_Stawka) += _Netto
+                    _zapisy_Vat(_Stawka) += _Vat
+                Catch ex As Exception
+                    Module_Form_Status.Form_Status_Dodaj_Opis("#CBłąd generowania zapisu VAT! " & vbNewLine & ex.Message, False, "", False, False)
+                End Try
 
             Next
 
             Try
+                If _zapisy.Count = 0 Then Exit Try
                 JK_OPT_Sesja = JK_OPT_Login.CreateSession
 
                 Dim JK_OPT_Vat As CDNRVAT.VAT = JK_OPT_Sesja.CreateObject("CDN.RejestryVat").AddNew
@@ -236,13 +248,15 @@ Public Module JK_ImportVAT_LANRITRO
                 JK_OPT_Vat.DataWys = CDate(Format(CDate(Mid(_liczba_dokumentow(0).Item("issue_date").ToString, 1, 10)), "yyyy-MM-01")).AddMonths(1).AddDays(-1)
                 JK_OPT_Vat.FormaPlatnosci = JK_OPT_Sesja.CreateObject("CDN.FormyPlatnosci").Item("FPl_Nazwa='przelew'")
 
-                Dim JK_OPT_Vat_El As CDNRVAT.VATElement = JK_OPT_Vat.Elementy.AddNew
+                For Each _Stawka As Double In _zapisy.Keys
+                    Dim JK_OPT_Vat_El As CDNRVAT.VATElement = JK_OPT_Vat.Elementy.AddNew
 
-                JK_OPT_Vat_El.Stawka = CDbl(IIf((_liczba_dokumentow(0)("vat_rate") & "").ToString.Replace(".", ",").Trim = "", 0, (_liczba_dokumentow(0)("vat_rate") & "").ToString.Replace(".", ",").Trim)) * 100
-                JK_OPT_Vat_El.Odliczenia = 1
-                JK_OPT_Vat_El.RodzajZakupu = 4
-                JK_OPT_Vat_El.Netto = CDbl(_zapisy)
-                JK_OPT_Vat_El.VAT = CDbl(_zapisy_Vat)
+                    JK_OPT_Vat_El.Stawka = _Stawka
+                    JK_OPT_Vat_El.Odliczenia = 1
+                    JK_OPT_Vat_El.RodzajZakupu = 4
+                    JK_OPT_Vat_El.Netto = CDbl(_zapisy(_Stawka))
+                    JK_OPT_Vat_El.VAT = CDbl(_zapisy_Vat(_Stawka))
+                Next
 
                 JK_OPT_Sesja.Save()
 
@@ -287,27 +301,27 @@ Public Module JK_ImportVAT_LANRITRO
             Try
                 Dim sRawTextFile, sNewTextFile As String
                 Dim oFileIN As StreamReader
-                Dim oStrmWrtr As StreamWriter
+                Dim oStrmWrtr As StreamWriter = Nothing
 
                 sRawTextFile = op.FileName
                 oFileIN = New StreamReader(sRawTextFile)
                 ' new file handling
                 sNewTextFile = Replace(op.FileName, op.SafeFileName, "New_" & op.SafeFileName)
-                oStrmWrtr = New StreamWriter(sNewTextFile)
 
                 Dim d As String = ""
 
                 Try
+                    oStrmWrtr = New StreamWriter(sNewTextFile)
                     Do
                         d = oFileIN.ReadLine()
 
                         If IsNothing(d) = True Then
                             Exit Do
                         End If
-                        If Mid(d, d.Length) = ";" Then
+                        If Right(d, 1) = ";" Then
                             d = Mid(d, 1, d.Length - 1)
                         End If
-                        If Mid(d, d.Length) = ";" Then
+                        If Right(d, 1) = ";" Then
                             d = Mid(d, 1, d.Length - 1)
                         End If
                         If Mid(d, 1, 1) = """" Then
@@ -324,12 +338,12 @@ Public Module JK_ImportVAT_LANRITRO
                         oStrmWrtr.Flush()
                         My.Application.DoEvents()
                     Loop
-                Catch ex As Exception
+                Finally
+                    oFileIN.Close()
+                    oFileIN = Nothing
+                    If IsNothing(oStrmWrtr) = False Then oStrmWrtr.Close()
+                    oStrmWrtr = Nothing
                 End Try
-                oFileIN.Close()
-                oFileIN = Nothing
-                oStrmWrtr.Close()
-                oStrmWrtr = Nothing
 
                 Dim b_Conn_Str As String = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & sNewTextFile.Replace("New_" & op.SafeFileName, "") & ";" & "Extended Properties=""Text;HDR=Yes;IMEX=1;FORMAT=CSVDelimited;CharacterSet=65001"""
                 Dim _Select As String
@@ -342,16 +356,19 @@ Public Module JK_ImportVAT_LANRITRO
 
                 ' Populate DataTable with a select statement.
                 Dim b_Adapter = New OleDbDataAdapter(b_Command)
-                b_Adapter.Fill(_DataTable)
-                b_Adapter.Dispose()
-                b_Command.Dispose()
-                b_Conn.Close()
-                b_Conn.Dispose()
-
                 Try
-                    File.Delete(sNewTextFile)
-                Catch EX As Exception
+                    b_Adapter.Fill(_DataTable)
+                Finally
+                    b_Adapter.Dispose()
+                    b_Command.Dispose()
+                    b_Conn.Close()
+                    b_Conn.Dispose()
 
+                    Try
+                        File.Delete(sNewTextFile)
+                    Catch EX As Exception
+
+                    End Try
                 End Try
 
                 For Each _DataRow As DataRow In _DataTable.Rows
@@ -422,11 +439,14 @@ Public Module JK_ImportVAT_LANRITRO
 
                 ' Populate DataTable with a select statement.
                 Dim b_Adapter = New OleDbDataAdapter(b_Command)
-                b_Adapter.Fill(_DataTable)
-                b_Adapter.Dispose()
-                b_Command.Dispose()
-                b_Conn.Close()
-                b_Conn.Dispose()
+                Try
+                    b_Adapter.Fill(_DataTable)
+                Finally
+                    b_Adapter.Dispose()
+                    b_Command.Dispose()
+                    b_Conn.Close()
+                    b_Conn.Dispose()
+                End Try
 
                 For Each _DataRow As DataRow In _DataTable.Rows
 

@@ -75,7 +75,8 @@ Public Class Test_Import
         Dim _Paragony As DataRow = Zapis(_Firma, "Paragony z 2024-03")
         Assert.Equal({"1", "Paragony z 2024-03", "2024-03-31", "2024-03-31", "2024-03-31", "2"},
                      {_Paragony("VaN_PodID"), _Paragony("VaN_Nazwa1"), Left(_Paragony("VaN_DataZap"), 10), Left(_Paragony("VaN_DataOpe"), 10), Left(_Paragony("VaN_DataWys"), 10), _Paragony("VaN_FPlID")})
-        Assert.Equal({"8", "140", "24.7"}, {"VaT_Stawka", "VaT_Netto", "VaT_VAT"}.Select(Function(k) Element(_Firma, _Paragony)(k).ToString))
+        ' One element a rate: FV/3 at 8%, the five others at 23%.
+        Assert.Equal({"8 50 4", "23 90 20.7"}, Zapisane(_Firma, "RejestryVatElementy").Where(Function(r) r("VaT_VaNID") = _Paragony("VaN_VaNID")).Select(Function(r) r("VaT_Stawka") & " " & r("VaT_Netto") & " " & r("VaT_VAT")))
     End Sub
 
     <Fact>

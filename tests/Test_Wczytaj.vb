@@ -21,7 +21,7 @@ Public Class Test_Wczytaj
     <Fact>
     Public Sub CSV_przez_przycisk_wczytuje_wersje_demo_z_czystymi_NIP()
         Assert.True(Wczytaj_Plik("lanritro.csv"))
-        ' Demo: the first 10 of 12 rows. NIPs lose prefixes, dots, spaces, dashes and invisible characters.
+        ' Demo: the first 10 of 12 rows (the empty line after FV/3 doesn't end the reading). NIPs lose prefixes, dots, spaces, dashes and invisible characters.
         Assert.Equal(New Object() {"7251801126", "5260250274", Nothing, "5260250274", "7251801126", Nothing, Nothing, Nothing, Nothing, Nothing}, Kolumna("c_nip"))
         ' The whole-line quotes and the trailing ";" are gone; so are "?", the zero-width space and "\N".
         Assert.Equal(New Object() {"FV/1/2024", "FV/2/2024", "FV/3/2024"}, Kolumna("invoice_number").Take(3))
