@@ -100,9 +100,9 @@ namespace JK_ImportVAT_LANRITRO
                         string PodPostalCode = Operators.ConcatenateObject(DaneFaktury[20], "").ToString();
                         string PodCity = Operators.ConcatenateObject(DaneFaktury[21], "").ToString();
                         string PodUlica = Operators.ConcatenateObject(DaneFaktury[18], "").ToString();
-                        string PodAdres = (Operators.ConcatenateObject(DaneFaktury[Conversions.ToInteger("address1")], "").ToString().Trim() + " " + Operators.ConcatenateObject(DaneFaktury[Conversions.ToInteger("address2")], "").ToString().Trim()).Trim();
+                        string PodAdres = PodUlica.Trim();
                         string PodNIP = ((object)DaneFaktury[0]).ToString().Replace(" ", "").Replace("-", "").Trim();
-                        object PodNazwa = Interaction.IIf(string.Equals(Operators.ConcatenateObject(DaneFaktury[Conversions.ToInteger("biz_name")], "").ToString().Trim(), ""), Operators.ConcatenateObject(DaneFaktury[Conversions.ToInteger("firstname")], "").ToString() + " " + Operators.ConcatenateObject(DaneFaktury[Conversions.ToInteger("lastname")], "").ToString(), Operators.ConcatenateObject(DaneFaktury[Conversions.ToInteger("biz_name")], "").ToString());
+                        object PodNazwa = Operators.ConcatenateObject(DaneFaktury[1], "").ToString();
 
                         // dodanie kontrahenta
                         CDNHeal.Kontrahent RVATPodmiot;
@@ -154,8 +154,8 @@ namespace JK_ImportVAT_LANRITRO
                             withBlock.FormaPlatnosci = (OP_KASBOLib.FormaPlatnosci)NewLateBinding.LateGet(NewLateBinding.LateGet(Module_LogowanieAutomatyczne.JK_OPT_Sesja, null, "CreateObject", new object[] { "CDN.FormyPlatnosci" }, null, null, null), null, "Item", new object[] { "FPl_Nazwa='przelew'" }, null, null, null);
 
 
-                            // Any failure while parsing this pair drops only this VAT element. The
-                            // entry is still checked and saved with the elements that did parse.
+                            // A failure while parsing a pair is handed on to the outer catch, which
+                            // reports it, and the entry is not saved with an amount missing.
                             try
                             {
                                 // Replacing the dot with a comma lets amounts written with a dot
@@ -192,11 +192,12 @@ namespace JK_ImportVAT_LANRITRO
                             }
                             catch (Exception ex)
                             {
+                                throw;
                             }
 
-                            // The second net/VAT pair (items 9 and 10) is read only when the
-                            // record has 10 or 11 items.
-                            if (DaneFaktury.Count > 9 & DaneFaktury.Count <= 11)
+                            // The second net/VAT pair (items 9 and 10) is read when the record
+                            // holds item 10.
+                            if (DaneFaktury.Count > 10)
                             {
                                 try
                                 {
@@ -224,11 +225,12 @@ namespace JK_ImportVAT_LANRITRO
                                 }
                                 catch (Exception ex)
                                 {
+                                    throw;
                                 }
                             }
 
-                            // With more than 11 items, the pair at 11 and 12 is read here.
-                            if (DaneFaktury.Count > 11)
+                            // With more than 12 items, the pair at 11 and 12 is read here.
+                            if (DaneFaktury.Count > 12)
                             {
                                 try
                                 {
@@ -256,6 +258,7 @@ namespace JK_ImportVAT_LANRITRO
                                 }
                                 catch (Exception ex)
                                 {
+                                    throw;
                                 }
                             }
                         }
@@ -484,10 +487,10 @@ namespace JK_ImportVAT_LANRITRO
                 JK_Bibliotekax_4.Module_Form_StatusTree.Form_StatusTree_Opis_Dodaj(Conversions.ToString(Operators.ConcatenateObject(Operators.ConcatenateObject(Operators.ConcatenateObject(Interaction.IIf(JK_Bibliotekax_4.Module_JK_Licencja._Czy_Wersja_Demo, "#C", ""), "Liczba dokumentów do przeniesienia: "), ilosc), Interaction.IIf(JK_Bibliotekax_4.Module_JK_Licencja._Czy_Wersja_Demo, " - wersja DEMO przenosi max 10 dokumentów.", ""))), JK_Bibliotekax_4.JK_TreeView.JK_Treenode_poziom.Poziom1, -1, JK_Bibliotekax_4.JK_TreeView.JK_StatusTree_Image.Ikona_Operatora_Debit, false, JK_Bibliotekax_4.JK_TreeView.Form_StatusTree_Dodaj_Opis_Kolory.Czarny);
                 JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis("Grupowanie zapisów bez NIP do jednego zapisu VAT", false);
                 JK_Bibliotekax_4.Module_Form_StatusTree.Form_StatusTree_Opis_Dodaj("Grupowanie zapisów bez NIP do jednego zapisu VAT", JK_Bibliotekax_4.JK_TreeView.JK_Treenode_poziom.Poziom1, -1, JK_Bibliotekax_4.JK_TreeView.JK_StatusTree_Image.Ikona_Bazy_Debit, false, JK_Bibliotekax_4.JK_TreeView.Form_StatusTree_Dodaj_Opis_Kolory.Czarny);
-                // Running totals in double. They are converted to decimal only when the single
-                // element is filled.
-                double sumanetto = 0d;
-                double sumavat = 0d;
+                // Running totals in double, one a VAT rate. They are converted to decimal only when
+                // the elements are filled.
+                var sumanetto = new System.Collections.Generic.Dictionary<double, double>();
+                var sumavat = new System.Collections.Generic.Dictionary<double, double>();
                 foreach (DataRow JedenWierszRemb in wiersze)
                 {
                     {
@@ -502,14 +505,29 @@ namespace JK_ImportVAT_LANRITRO
                             , JedenWierszRemb["invoice_number"]), ")"), Constants.vbNewLine), " dla kontrahenta: "), (Interaction.IIf(string.Equals(((object)JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(RuntimeHelpers.GetObjectValue(JedenWierszRemb["biz_name"]), "")).ToString().Trim(), ""), "Paragon", RuntimeHelpers.GetObjectValue(JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(RuntimeHelpers.GetObjectValue(JedenWierszRemb["biz_name"]), ""))))));
                         JK_ImportVAT_LANRITRO.My.MyProject.Application.DoEvents();
                         // Blank amounts count as 0 instead of failing the whole group. A
-                        // non-numeric value still throws, and nothing catches it in this loop.
-                        sumanetto += Conversions.ToDouble(Interaction.IIf(string.Equals(Conversions.ToString(NewLateBinding.LateGet(JedenWierszRemb["net_value"], null, "ToString", new object[0], null, null, null)).Replace(".", ",").Trim(), ""), 0, Conversions.ToString(NewLateBinding.LateGet(JedenWierszRemb["net_value"], null, "ToString", new object[0], null, null, null)).Replace(".", ",").Trim()));
-                        sumavat += Conversions.ToDouble(Interaction.IIf(string.Equals(Conversions.ToString(NewLateBinding.LateGet(JedenWierszRemb["vat_value"], null, "ToString", new object[0], null, null, null)).Replace(".", ",").Trim(), ""), 0, Conversions.ToString(NewLateBinding.LateGet(JedenWierszRemb["vat_value"], null, "ToString", new object[0], null, null, null)).Replace(".", ",").Trim()));
+                        // non-numeric value is reported, and the row is left out of the sums.
+                        try
+                        {
+                            double stawka = Conversions.ToDouble(Interaction.IIf(string.Equals(Conversions.ToString(NewLateBinding.LateGet(JedenWierszRemb["vat_rate"], null, "ToString", new object[0], null, null, null)).Replace(".", ",").Trim(), ""), 0, Conversions.ToString(NewLateBinding.LateGet(JedenWierszRemb["vat_rate"], null, "ToString", new object[0], null, null, null)).Replace(".", ",").Trim())) * 100d;
+                            double netto = Conversions.ToDouble(Interaction.IIf(string.Equals(Conversions.ToString(NewLateBinding.LateGet(JedenWierszRemb["net_value"], null, "ToString", new object[0], null, null, null)).Replace(".", ",").Trim(), ""), 0, Conversions.ToString(NewLateBinding.LateGet(JedenWierszRemb["net_value"], null, "ToString", new object[0], null, null, null)).Replace(".", ",").Trim()));
+                            double vat = Conversions.ToDouble(Interaction.IIf(string.Equals(Conversions.ToString(NewLateBinding.LateGet(JedenWierszRemb["vat_value"], null, "ToString", new object[0], null, null, null)).Replace(".", ",").Trim(), ""), 0, Conversions.ToString(NewLateBinding.LateGet(JedenWierszRemb["vat_value"], null, "ToString", new object[0], null, null, null)).Replace(".", ",").Trim()));
+                            if (!sumanetto.ContainsKey(stawka))
+                            {
+                                sumanetto.Add(stawka, 0d);
+                                sumavat.Add(stawka, 0d);
+                            }
+                            sumanetto[stawka] += netto;
+                            sumavat[stawka] += vat;
+                        }
+                        catch (Exception ex)
+                        {
+                            JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis("#CBłąd generowania zapisu VAT! " + "\r\n" + ex.Message, false);
+                        }
                     }
                 }
 
-                // No rows means no entry. A month with no receipts creates nothing.
-                if (wiersze.Length > 0)
+                // No summed rows means no entry. A month with no receipts creates nothing.
+                if (sumanetto.Count > 0)
                 {
                     try
                     {
@@ -552,14 +570,15 @@ namespace JK_ImportVAT_LANRITRO
                             // opcjonalnie mozemy podac forme platnosci wyszukana po jej nazwie
                             ((CDNRVAT.IVAT)VAT).FormaPlatnosci = (OP_KASBOLib.FormaPlatnosci)NewLateBinding.LateGet(NewLateBinding.LateGet(Module_LogowanieAutomatyczne.JK_OPT_Sesja, null, "CreateObject", new object[] { "CDN.FormyPlatnosci" }, null, null, null), null, "Item", new object[] { "FPl_Nazwa='przelew'" }, null, null, null);
 
-                            // dodanie elementu VAT
-                            CDNRVAT.VATElement eVATElement = (CDNRVAT.VATElement)((CDNRVAT.IVAT)VAT).Elementy.AddNew(System.Reflection.Missing.Value);
+                            // dodanie elementu VAT, one a rate
+                            foreach (double stawka in sumanetto.Keys)
                             {
-                                ((CDNRVAT.IVATElement)eVATElement).Stawka = Conversions.ToDouble(Interaction.IIf(string.Equals(Conversions.ToString(NewLateBinding.LateGet(wiersze[0]["vat_rate"], null, "ToString", new object[0], null, null, null)).Replace(".", ",").Trim(), ""), 0, Conversions.ToString(NewLateBinding.LateGet(wiersze[0]["vat_rate"], null, "ToString", new object[0], null, null, null)).Replace(".", ",").Trim())) * 100d;
+                                CDNRVAT.VATElement eVATElement = (CDNRVAT.VATElement)((CDNRVAT.IVAT)VAT).Elementy.AddNew(System.Reflection.Missing.Value);
+                                ((CDNRVAT.IVATElement)eVATElement).Stawka = stawka;
                                 ((CDNRVAT.IVATElement)eVATElement).Odliczenia = 1;
                                 ((CDNRVAT.IVATElement)eVATElement).RodzajZakupu = 4;
-                                ((CDNRVAT.IVATElement)eVATElement).Netto = Convert.ToDecimal(sumanetto);
-                                ((CDNRVAT.IVATElement)eVATElement).VAT = Convert.ToDecimal(sumavat);
+                                ((CDNRVAT.IVATElement)eVATElement).Netto = Convert.ToDecimal(sumanetto[stawka]);
+                                ((CDNRVAT.IVATElement)eVATElement).VAT = Convert.ToDecimal(sumavat[stawka]);
                             }
 
                             // Unlike the per-document routines, no duplicate check runs here.
