@@ -44,7 +44,6 @@ Public Module JK_ImportVAT_LANRITRO
 
             Wylogowanie(Nothing, False)
             Form1.Button_Zapisz.Enabled = False
-            Dim x As Object = CreateObject("CDNBase.Application")
         End If
     End Sub
 
@@ -254,8 +253,8 @@ Public Module JK_ImportVAT_LANRITRO
                     JK_OPT_Vat_El.Stawka = _Stawka
                     JK_OPT_Vat_El.Odliczenia = 1
                     JK_OPT_Vat_El.RodzajZakupu = 4
-                    JK_OPT_Vat_El.Netto = CDbl(_zapisy(_Stawka))
-                    JK_OPT_Vat_El.VAT = CDbl(_zapisy_Vat(_Stawka))
+                    JK_OPT_Vat_El.Netto = _zapisy(_Stawka)
+                    JK_OPT_Vat_El.VAT = _zapisy_Vat(_Stawka)
                 Next
 
                 JK_OPT_Sesja.Save()
@@ -413,8 +412,6 @@ Public Module JK_ImportVAT_LANRITRO
         _DataTable = New DataTable
         Dim op As OpenFileDialog = New OpenFileDialog()
 
-        Dim _Nazwa_Pliku_XLS As String
-
         op.Filter = "Excel 2007|*.xlsx|Excel 97-2003|*.xls"
         op.FileName = "*.xlsx"
         op.ShowDialog()
@@ -424,8 +421,6 @@ Public Module JK_ImportVAT_LANRITRO
             Try
                 Dim b_Conn_Str As String
                 Dim _Select As String
-
-                _Nazwa_Pliku_XLS = op.FileName
 
                 b_Conn_Str = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & op.FileName & ";Extended Properties='Excel 12.0;HDR=YES;IMEX=1';"
 
