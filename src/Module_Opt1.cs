@@ -2,7 +2,6 @@ using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
 using System;
 using System.Data;
-using System.Runtime.CompilerServices;
 
 namespace JK_ImportVAT_LANRITRO
 {
@@ -39,7 +38,6 @@ namespace JK_ImportVAT_LANRITRO
         /// </summary>
         public static bool demo = true;
 
-        // MARK: Zapisz
         public static void Zapisz_PLIK_LANRITRO()
         {
             // Logs out any session left from an earlier run before a new application object is
@@ -68,7 +66,6 @@ namespace JK_ImportVAT_LANRITRO
             }
         }
 
-        // MARK: Dodaj_VAT
         public static void Dodaj_Vat()
         {
             // Processes the positional records in tbl_Faktury. The LANRITRO routines below work
@@ -79,9 +76,8 @@ namespace JK_ImportVAT_LANRITRO
                 JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis("Liczba dokumentów do przeniesienia: " + Conversions.ToString(liczba_faktur), false);
                 if (demo)
                     JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis("#CWersja DEMO przenosi max 10 dokumentów.", false);
-                foreach (var DaneFaktury2 in tbl_Faktury)
+                foreach (System.Collections.ArrayList DaneFaktury in tbl_Faktury)
                 {
-                    var DaneFaktury = (System.Collections.ArrayList)DaneFaktury2;
                     licznik = checked(licznik + 1);
                     JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis("Generuję zapisy vat dla kontrahenta: " + DaneFaktury[0].ToString().Trim() + "\r\n" + DaneFaktury[1].ToString().Trim() + "\r\nDokument: " + DaneFaktury[5].ToString().Trim(), false);
                     JK_ImportVAT_LANRITRO.My.MyProject.Forms.Form1.TSL_Status.Text = "Generuję zapisy dla: " + DaneFaktury[0].ToString().Trim() + "\r\nDokument: " + DaneFaktury[5].ToString().Trim();
@@ -91,7 +87,7 @@ namespace JK_ImportVAT_LANRITRO
                     try
                     {
                         // tworzenie sesji
-                        Module_LogowanieAutomatyczne.JK_OPT_Sesja = RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(Module_LogowanieAutomatyczne.JK_OPT_Login, null, "CreateSession", new object[0], null, null, null));
+                        Module_LogowanieAutomatyczne.JK_OPT_Sesja = NewLateBinding.LateGet(Module_LogowanieAutomatyczne.JK_OPT_Login, null, "CreateSession", new object[0], null, null, null);
                         // tworzenie zapisu VAT
                         CDNRVAT.VAT VAT = (CDNRVAT.VAT)NewLateBinding.LateGet(NewLateBinding.LateGet(Module_LogowanieAutomatyczne.JK_OPT_Sesja, null, "CreateObject", new object[] { "CDN.RejestryVat" }, null, null, null), null, "AddNew", new object[0], null, null, null);
                         // Contractors created here are marked as cash-accounted unless the file
@@ -101,35 +97,34 @@ namespace JK_ImportVAT_LANRITRO
                         string PodCity = Operators.ConcatenateObject(DaneFaktury[21], "").ToString();
                         string PodUlica = Operators.ConcatenateObject(DaneFaktury[18], "").ToString();
                         string PodAdres = PodUlica.Trim();
-                        string PodNIP = ((object)DaneFaktury[0]).ToString().Replace(" ", "").Replace("-", "").Trim();
+                        string PodNIP = DaneFaktury[0].ToString().Replace(" ", "").Replace("-", "").Trim();
                         object PodNazwa = Operators.ConcatenateObject(DaneFaktury[1], "").ToString();
 
                         // dodanie kontrahenta
                         CDNHeal.Kontrahent RVATPodmiot;
                         // The NIP is compared after removing spaces and hyphens, the same cleaning
                         // used for the lookup. Formatting differences in the file do not matter.
-                        if (!string.Equals(_Nip_Nieokreslony, ((object)DaneFaktury[0]).ToString().Replace(" ", "").Replace("-", "").Trim()))
+                        if (!string.Equals(_Nip_Nieokreslony, DaneFaktury[0].ToString().Replace(" ", "").Replace("-", "").Trim()))
                         {
                             // Item throws when no contractor has this NIP. The catch then creates
                             // one, so a missing contractor is not an error.
                             try
                             {
-                                // MARK: Item Knt_Nip
                                 RVATPodmiot = (CDNHeal.Kontrahent)NewLateBinding.LateGet(NewLateBinding.LateGet(Module_LogowanieAutomatyczne.JK_OPT_Sesja, null, "CreateObject", new object[] { "CDN.Kontrahenci" }, null, null, null), null, "Item", new object[1]
                                 {
-                                    "Knt_Nip='" + ((object)DaneFaktury[0]).ToString().Replace(" ", "").Replace("-", "").Trim().Replace("'", "''") + "'"
+                                    "Knt_Nip='" + DaneFaktury[0].ToString().Replace(" ", "").Replace("-", "").Trim().Replace("'", "''") + "'"
                                 }, null, null, null);
                             }
                             catch (Exception ex)
                             {
-                                RVATPodmiot = (CDNHeal.Kontrahent)(object)JK_Bibliotekax_4.JK_Module_Optima.JK_OPT_Dodaj_KNT_dla_VAT(Module_LogowanieAutomatyczne.JK_OPT_Login, Module_LogowanieAutomatyczne.JK_OPT_Sesja, false, OznaczacKasowo, PodAdres, Conversions.ToString(PodNIP), Conversions.ToString(PodNIP), Conversions.ToString(PodNazwa), Conversions.ToString(PodPostalCode), Conversions.ToString(PodCity), Conversions.ToString(PodUlica), "telefon", "email", "Polska");
+                                RVATPodmiot = (CDNHeal.Kontrahent)JK_Bibliotekax_4.JK_Module_Optima.JK_OPT_Dodaj_KNT_dla_VAT(Module_LogowanieAutomatyczne.JK_OPT_Login, Module_LogowanieAutomatyczne.JK_OPT_Sesja, false, OznaczacKasowo, PodAdres, PodNIP, PodNIP, Conversions.ToString(PodNazwa), PodPostalCode, PodCity, PodUlica, "telefon", "email", "Polska");
                             }
                         }
                         else
                         {
                             // The record carries the undefined NIP, so no lookup is tried and the
                             // helper supplies the contractor.
-                            RVATPodmiot = (CDNHeal.Kontrahent)(object)JK_Bibliotekax_4.JK_Module_Optima.JK_OPT_Dodaj_KNT_dla_VAT(Module_LogowanieAutomatyczne.JK_OPT_Login, Module_LogowanieAutomatyczne.JK_OPT_Sesja, false, OznaczacKasowo, PodAdres, Conversions.ToString(PodNIP), Conversions.ToString(PodNIP), Conversions.ToString(PodNazwa), Conversions.ToString(PodPostalCode), Conversions.ToString(PodCity), Conversions.ToString(PodUlica), "telefon", "email", "Polska");
+                            RVATPodmiot = (CDNHeal.Kontrahent)JK_Bibliotekax_4.JK_Module_Optima.JK_OPT_Dodaj_KNT_dla_VAT(Module_LogowanieAutomatyczne.JK_OPT_Login, Module_LogowanieAutomatyczne.JK_OPT_Sesja, false, OznaczacKasowo, PodAdres, PodNIP, PodNIP, Conversions.ToString(PodNazwa), PodPostalCode, PodCity, PodUlica, "telefon", "email", "Polska");
                         }
 
                         // dodanie podmiotu do zapisu VAT
@@ -330,7 +325,7 @@ namespace JK_ImportVAT_LANRITRO
 
                 // The selection matches the one used for ilosc, so the "(n z ilosc)" progress
                 // stays consistent.
-                foreach (DataRow JedenWierszRemb in JK_ImportVAT_LANRITRO.My.MyProject.Forms.Form1.CheckBox_GrupujParagon.Checked ? _DataTable.Select("not c_nip is null") : _DataTable.Select())
+                foreach (DataRow JedenWiersz in JK_ImportVAT_LANRITRO.My.MyProject.Forms.Form1.CheckBox_GrupujParagon.Checked ? _DataTable.Select("not c_nip is null") : _DataTable.Select())
                 {
                     // The counter rises before the try, so rows that fail still advance the
                     // numbering.
@@ -341,40 +336,39 @@ namespace JK_ImportVAT_LANRITRO
                         JK_ImportVAT_LANRITRO.My.MyProject.Forms.Form1.TSL_Status.Font = new System.Drawing.Font(JK_ImportVAT_LANRITRO.My.MyProject.Forms.Form1.TSL_Status.Font.SystemFontName, 8f, System.Drawing.FontStyle.Regular);
 
                         // Rows with no biz_name are shown as "Paragon".
-                        JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis(Conversions.ToString(Operators.ConcatenateObject("(" + Conversions.ToString(licznik) + " z " + Conversions.ToString(ilosc) + ") Generuję zapisy VAT dla kontrahenta: ", (Interaction.IIf(string.Equals(((object)JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(RuntimeHelpers.GetObjectValue(JedenWierszRemb["biz_name"]), "")).ToString().Trim(), ""), "Paragon", RuntimeHelpers.GetObjectValue(JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(RuntimeHelpers.GetObjectValue(JedenWierszRemb["biz_name"]), "")))))), false);
-                        JK_Bibliotekax_4.Module_Form_StatusTree.Form_StatusTree_Opis_Dodaj(Conversions.ToString(Operators.ConcatenateObject("(" + Conversions.ToString(licznik) + " z " + Conversions.ToString(ilosc) + ") Generuję zapisy VAT dla kontrahenta: ", (Interaction.IIf(string.Equals(((object)JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(RuntimeHelpers.GetObjectValue(JedenWierszRemb["biz_name"]), "")).ToString().Trim(), ""), "Paragon", RuntimeHelpers.GetObjectValue(JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(RuntimeHelpers.GetObjectValue(JedenWierszRemb["biz_name"]), "")))))), JK_Bibliotekax_4.JK_TreeView.JK_Treenode_poziom.Poziom1, -1, JK_Bibliotekax_4.JK_TreeView.JK_StatusTree_Image.Ikona_Bazy_Debit, false, JK_Bibliotekax_4.JK_TreeView.Form_StatusTree_Dodaj_Opis_Kolory.Czarny);
+                        JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis(Conversions.ToString(Operators.ConcatenateObject("(" + Conversions.ToString(licznik) + " z " + Conversions.ToString(ilosc) + ") Generuję zapisy VAT dla kontrahenta: ", (Interaction.IIf(string.Equals(JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(JedenWiersz["biz_name"], "").ToString().Trim(), ""), "Paragon", JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(JedenWiersz["biz_name"], ""))))), false);
+                        JK_Bibliotekax_4.Module_Form_StatusTree.Form_StatusTree_Opis_Dodaj(Conversions.ToString(Operators.ConcatenateObject("(" + Conversions.ToString(licznik) + " z " + Conversions.ToString(ilosc) + ") Generuję zapisy VAT dla kontrahenta: ", (Interaction.IIf(string.Equals(JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(JedenWiersz["biz_name"], "").ToString().Trim(), ""), "Paragon", JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(JedenWiersz["biz_name"], ""))))), JK_Bibliotekax_4.JK_TreeView.JK_Treenode_poziom.Poziom1, -1, JK_Bibliotekax_4.JK_TreeView.JK_StatusTree_Image.Ikona_Bazy_Debit, false, JK_Bibliotekax_4.JK_TreeView.Form_StatusTree_Dodaj_Opis_Kolory.Czarny);
 
-                        JK_ImportVAT_LANRITRO.My.MyProject.Forms.Form1.TSL_Status.Text = Conversions.ToString(Operators.ConcatenateObject("(" + Conversions.ToString(licznik) + " z " + Conversions.ToString(ilosc) + ") Generuję zapisy VAT dla kontrahenta: " + Constants.vbNewLine, (Interaction.IIf(string.Equals(((object)JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(RuntimeHelpers.GetObjectValue(JedenWierszRemb["biz_name"]), "")).ToString().Trim(), ""), "Paragon", RuntimeHelpers.GetObjectValue(JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(RuntimeHelpers.GetObjectValue(JedenWierszRemb["biz_name"]), ""))))));
+                        JK_ImportVAT_LANRITRO.My.MyProject.Forms.Form1.TSL_Status.Text = Conversions.ToString(Operators.ConcatenateObject("(" + Conversions.ToString(licznik) + " z " + Conversions.ToString(ilosc) + ") Generuję zapisy VAT dla kontrahenta: " + Constants.vbNewLine, (Interaction.IIf(string.Equals(JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(JedenWiersz["biz_name"], "").ToString().Trim(), ""), "Paragon", JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(JedenWiersz["biz_name"], "")))));
                         JK_ImportVAT_LANRITRO.My.MyProject.Application.DoEvents();
 
                         // tworzenie sesji
-                        Module_LogowanieAutomatyczne.JK_OPT_Sesja = RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(Module_LogowanieAutomatyczne.JK_OPT_Login, null, "CreateSession", new object[0], null, null, null));
+                        Module_LogowanieAutomatyczne.JK_OPT_Sesja = NewLateBinding.LateGet(Module_LogowanieAutomatyczne.JK_OPT_Login, null, "CreateSession", new object[0], null, null, null);
                         // tworzenie zapisu VAT
                         CDNRVAT.VAT VAT = (CDNRVAT.VAT)NewLateBinding.LateGet(NewLateBinding.LateGet(Module_LogowanieAutomatyczne.JK_OPT_Sesja, null, "CreateObject", new object[] { "CDN.RejestryVat" }, null, null, null), null, "AddNew", new object[0], null, null, null);
                         // dodaj podmiot zgodnie z przyjęta zasada
                         CDNHeal.Kontrahent RVATPodmiot = new CDNHeal.KontrahentClass();
                         bool OznaczacKasowo = JK_ImportVAT_LANRITRO.My.MyProject.Forms.Form1.pom_TYP_PLIKU != "CSV";
-                        string PodAdres = (Operators.ConcatenateObject(JedenWierszRemb["address1"], "").ToString().Trim() + " " + Operators.ConcatenateObject(JedenWierszRemb["address2"], "").ToString().Trim()).Trim();
+                        string PodAdres = (Operators.ConcatenateObject(JedenWiersz["address1"], "").ToString().Trim() + " " + Operators.ConcatenateObject(JedenWiersz["address2"], "").ToString().Trim()).Trim();
                         // Spaces and hyphens are removed, so a NIP written with separators matches
                         // the stored NIP.
-                        string PodNIP = JedenWierszRemb["c_nip"].ToString().Replace(" ", "").Replace("-", "").Trim();
-                        object PodNazwa = Interaction.IIf(string.Equals(Conversions.ToString(NewLateBinding.LateGet(JedenWierszRemb["biz_name"], null, "ToString", new object[0], null, null, null)).Trim(), ""), Conversions.ToString(NewLateBinding.LateGet(JedenWierszRemb["firstname"], null, "ToString", new object[0], null, null, null)) + " " + Conversions.ToString(NewLateBinding.LateGet(JedenWierszRemb["lastname"], null, "ToString", new object[0], null, null, null)), Conversions.ToString(NewLateBinding.LateGet(JedenWierszRemb["biz_name"], null, "ToString", new object[0], null, null, null)));
-                        string PodPostalCode = ((object)JedenWierszRemb["postal_code"]).ToString();
-                        string PodCity = ((object)JedenWierszRemb["city"]).ToString();
-                        object cUlica = (Conversions.ToString(NewLateBinding.LateGet(JedenWierszRemb["address1"], null, "ToString", new object[0], null, null, null)) + " " + Conversions.ToString(NewLateBinding.LateGet(JedenWierszRemb["address2"], null, "ToString", new object[0], null, null, null))).Trim();
+                        string PodNIP = JedenWiersz["c_nip"].ToString().Replace(" ", "").Replace("-", "").Trim();
+                        object PodNazwa = Interaction.IIf(string.Equals(JedenWiersz["biz_name"].ToString().Trim(), ""), JedenWiersz["firstname"].ToString() + " " + JedenWiersz["lastname"].ToString(), JedenWiersz["biz_name"].ToString());
+                        string PodPostalCode = JedenWiersz["postal_code"].ToString();
+                        string PodCity = JedenWiersz["city"].ToString();
+                        object cUlica = (JedenWiersz["address1"].ToString() + " " + JedenWiersz["address2"].ToString()).Trim();
                         // dodanie kontrahenta
-                        if (!string.Equals(Conversions.ToString(NewLateBinding.LateGet(JedenWierszRemb["c_nip"], null, "ToString", new object[0], null, null, null)).Trim(), ""))
+                        if (!string.Equals(JedenWiersz["c_nip"].ToString().Trim(), ""))
                         {
                             try
                             {
-                                // MARK: Item Knt_Nip
-                                RVATPodmiot = (CDNHeal.Kontrahent)NewLateBinding.LateGet(NewLateBinding.LateGet(Module_LogowanieAutomatyczne.JK_OPT_Sesja, null, "CreateObject", new object[] { "CDN.Kontrahenci" }, null, null, null), null, "Item", new object[1] { "Knt_Nip='" + Interaction.IIf(string.Equals(Conversions.ToString(JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(RuntimeHelpers.GetObjectValue(JedenWierszRemb["c_nip"]), "")).Trim(), ""), "Paragon", RuntimeHelpers.GetObjectValue(JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(RuntimeHelpers.GetObjectValue(JedenWierszRemb["c_nip"]), ""))).ToString().Replace(" ", "").Replace("-", "").Trim().Replace("'", "''") + "'" }, null, null, null);
+                                RVATPodmiot = (CDNHeal.Kontrahent)NewLateBinding.LateGet(NewLateBinding.LateGet(Module_LogowanieAutomatyczne.JK_OPT_Sesja, null, "CreateObject", new object[] { "CDN.Kontrahenci" }, null, null, null), null, "Item", new object[1] { "Knt_Nip='" + Interaction.IIf(string.Equals(Conversions.ToString(JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(JedenWiersz["c_nip"], "")).Trim(), ""), "Paragon", JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(JedenWiersz["c_nip"], "")).ToString().Replace(" ", "").Replace("-", "").Trim().Replace("'", "''") + "'" }, null, null, null);
                             }
                             catch (Exception ex)
                             {
                                 // Reached when Item finds no contractor with this NIP. The
                                 // contractor is created from the row's address and name data.
-                                RVATPodmiot = (CDNHeal.Kontrahent)(object)JK_Bibliotekax_4.JK_Module_Optima.JK_OPT_Dodaj_KNT_dla_VAT(Module_LogowanieAutomatyczne.JK_OPT_Login, Module_LogowanieAutomatyczne.JK_OPT_Sesja, false, OznaczacKasowo, PodAdres, Conversions.ToString(PodNIP), Conversions.ToString(PodNIP), Conversions.ToString(PodNazwa), Conversions.ToString(PodPostalCode), Conversions.ToString(PodCity), Conversions.ToString(cUlica), "", "", "Polska");
+                                RVATPodmiot = (CDNHeal.Kontrahent)JK_Bibliotekax_4.JK_Module_Optima.JK_OPT_Dodaj_KNT_dla_VAT(Module_LogowanieAutomatyczne.JK_OPT_Login, Module_LogowanieAutomatyczne.JK_OPT_Sesja, false, OznaczacKasowo, PodAdres, PodNIP, PodNIP, Conversions.ToString(PodNazwa), PodPostalCode, PodCity, Conversions.ToString(cUlica), "", "", "Polska");
                             }
                         }
                         else
@@ -382,7 +376,7 @@ namespace JK_ImportVAT_LANRITRO
                             // A row without a NIP is still saved. It uses the undefined
                             // contractor, and the "#P" message records the substitution.
                             JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis(Conversions.ToString(Operators.ConcatenateObject(Operators.ConcatenateObject("#PBłąd dodawania kontrahenta (brak NIP-u): ", NewLateBinding.LateGet(PodNazwa, null, "Trim", new object[0], null, null, null)), "|Użyję kontrahenta: !NIEOKREŚLONY!")), false);
-                            RVATPodmiot = (CDNHeal.Kontrahent)(object)JK_Bibliotekax_4.JK_Module_Optima.JK_OPT_Uzyj_KNT_Nieokreslony(Module_LogowanieAutomatyczne.JK_OPT_Sesja, OznaczacKasowo, PodAdres, "", Conversions.ToString(PodNazwa), Conversions.ToString(PodPostalCode), Conversions.ToString(PodCity), Conversions.ToString(cUlica), "", "", "Polska");
+                            RVATPodmiot = (CDNHeal.Kontrahent)JK_Bibliotekax_4.JK_Module_Optima.JK_OPT_Uzyj_KNT_Nieokreslony(Module_LogowanieAutomatyczne.JK_OPT_Sesja, OznaczacKasowo, PodAdres, "", Conversions.ToString(PodNazwa), PodPostalCode, PodCity, Conversions.ToString(cUlica), "", "", "Polska");
                         }
 
                         // dodanie podmiotu do zapisu VAT
@@ -393,13 +387,13 @@ namespace JK_ImportVAT_LANRITRO
                         ((CDNRVAT.IVAT)VAT).NipE = RVATPodmiot.NipE;
                         // setting properties of the entry
                         {
-                            ((CDNRVAT.IVAT)VAT).Dokument = Conversions.ToString(JedenWierszRemb["invoice_number"]);
+                            ((CDNRVAT.IVAT)VAT).Dokument = Conversions.ToString(JedenWiersz["invoice_number"]);
                             ((CDNRVAT.IVAT)VAT).JPK_FA = 1;
                             ((CDNRVAT.IVAT)VAT).Typ = 2;
                             ((CDNRVAT.IVAT)VAT).Rejestr = "SPRZEDAŻ";
-                            ((CDNRVAT.IVAT)VAT).DataZap = Conversions.ToDate(Strings.Format(Conversions.ToDate(Strings.Mid(JedenWierszRemb["issue_date"].ToString(), 1, 10)), "yyyy-MM-dd"));
-                            ((CDNRVAT.IVAT)VAT).DataOpe = Conversions.ToDate(Strings.Format(Conversions.ToDate(Strings.Mid(JedenWierszRemb["issue_date"].ToString(), 1, 10)), "yyyy-MM-dd"));
-                            ((CDNRVAT.IVAT)VAT).DataWys = Conversions.ToDate(Strings.Format(Conversions.ToDate(Strings.Mid(JedenWierszRemb["issue_date"].ToString(), 1, 10)), "yyyy-MM-dd"));
+                            ((CDNRVAT.IVAT)VAT).DataZap = Conversions.ToDate(Strings.Format(Conversions.ToDate(Strings.Mid(JedenWiersz["issue_date"].ToString(), 1, 10)), "yyyy-MM-dd"));
+                            ((CDNRVAT.IVAT)VAT).DataOpe = Conversions.ToDate(Strings.Format(Conversions.ToDate(Strings.Mid(JedenWiersz["issue_date"].ToString(), 1, 10)), "yyyy-MM-dd"));
+                            ((CDNRVAT.IVAT)VAT).DataWys = Conversions.ToDate(Strings.Format(Conversions.ToDate(Strings.Mid(JedenWiersz["issue_date"].ToString(), 1, 10)), "yyyy-MM-dd"));
 
 
                             // opcjonalnie mozemy podac forme platnosci wyszukana po jej nazwie
@@ -408,11 +402,11 @@ namespace JK_ImportVAT_LANRITRO
                             // One element per row. Unlike Dodaj_Vat, the rate is taken from the
                             // file rather than derived from the amounts.
                             CDNRVAT.VATElement eVATElement = (CDNRVAT.VATElement)((CDNRVAT.IVAT)VAT).Elementy.AddNew(System.Reflection.Missing.Value);
-                            ((CDNRVAT.IVATElement)eVATElement).Stawka = Conversions.ToDouble(Interaction.IIf(string.Equals(Conversions.ToString(NewLateBinding.LateGet(JedenWierszRemb["vat_rate"], null, "ToString", new object[0], null, null, null)).Replace(".", ",").Trim(), ""), 0, Conversions.ToString(NewLateBinding.LateGet(JedenWierszRemb["vat_rate"], null, "ToString", new object[0], null, null, null)).Replace(".", ","))) * 100d;
+                            ((CDNRVAT.IVATElement)eVATElement).Stawka = Conversions.ToDouble(Interaction.IIf(string.Equals(JedenWiersz["vat_rate"].ToString().Replace(".", ",").Trim(), ""), 0, JedenWiersz["vat_rate"].ToString().Replace(".", ","))) * 100d;
                             ((CDNRVAT.IVATElement)eVATElement).Odliczenia = 1;
                             ((CDNRVAT.IVATElement)eVATElement).RodzajZakupu = 4;
-                            ((CDNRVAT.IVATElement)eVATElement).Netto = new decimal(Conversions.ToDouble(Operators.ConcatenateObject(JedenWierszRemb["net_value"], "").ToString().Replace(".", ",")));
-                            ((CDNRVAT.IVATElement)eVATElement).VAT = new decimal(Conversions.ToDouble(Interaction.IIf(string.Equals(Operators.ConcatenateObject(JedenWierszRemb["vat_value"], "").ToString().Replace(".", ",").Trim(), ""), 0, Operators.ConcatenateObject(JedenWierszRemb["vat_value"], "").ToString().Replace(".", ",").Trim())));
+                            ((CDNRVAT.IVATElement)eVATElement).Netto = new decimal(Conversions.ToDouble(Operators.ConcatenateObject(JedenWiersz["net_value"], "").ToString().Replace(".", ",")));
+                            ((CDNRVAT.IVATElement)eVATElement).VAT = new decimal(Conversions.ToDouble(Interaction.IIf(string.Equals(Operators.ConcatenateObject(JedenWiersz["vat_value"], "").ToString().Replace(".", ",").Trim(), ""), 0, Operators.ConcatenateObject(JedenWiersz["vat_value"], "").ToString().Replace(".", ",").Trim())));
                         }
 
                         string duplikat = VAT.SprawdzDuplikatVATEx(0);
@@ -491,26 +485,26 @@ namespace JK_ImportVAT_LANRITRO
                 // the elements are filled.
                 var sumanetto = new System.Collections.Generic.Dictionary<double, double>();
                 var sumavat = new System.Collections.Generic.Dictionary<double, double>();
-                foreach (DataRow JedenWierszRemb in wiersze)
+                foreach (DataRow JedenWiersz in wiersze)
                 {
                     {
                         licznik = checked(licznik + 1);
                         JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis(Conversions.ToString(Operators.ConcatenateObject(Operators.ConcatenateObject("(" + Conversions.ToString(licznik) + " z " + Conversions.ToString(ilosc) + ") Sumuję zapisy VAT (dokument: "
-                                , JedenWierszRemb["invoice_number"]) + ") dla kontrahenta: ", (Interaction.IIf(string.Equals(((object)JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(RuntimeHelpers.GetObjectValue(JedenWierszRemb["biz_name"]), "")).ToString().Trim(), ""), "Paragon", RuntimeHelpers.GetObjectValue(JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(RuntimeHelpers.GetObjectValue(JedenWierszRemb["biz_name"]), "")))))), false);
+                                , JedenWiersz["invoice_number"]) + ") dla kontrahenta: ", (Interaction.IIf(string.Equals(JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(JedenWiersz["biz_name"], "").ToString().Trim(), ""), "Paragon", JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(JedenWiersz["biz_name"], ""))))), false);
                         JK_Bibliotekax_4.Module_Form_StatusTree.Form_StatusTree_Opis_Zmien(Conversions.ToString(Operators.ConcatenateObject(Operators.ConcatenateObject("(" + Conversions.ToString(licznik) + " z " + Conversions.ToString(ilosc)
                                                                                                                                                                    + ") Sumuję zapisy VAT (dokument: "
-                                                                                                                                                                   , JedenWierszRemb["invoice_number"]) + ") dla kontrahenta: ", (Interaction.IIf(string.Equals(((object)JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(RuntimeHelpers.GetObjectValue(JedenWierszRemb["biz_name"]), "")).ToString().Trim(), ""), "Paragon", RuntimeHelpers.GetObjectValue(JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(RuntimeHelpers.GetObjectValue(JedenWierszRemb["biz_name"]), "")))))), JK_Bibliotekax_4.JK_TreeView.JK_Treenode_poziom.Poziom5, -1, JK_Bibliotekax_4.JK_TreeView.JK_StatusTree_Image.Ikona_Bazy_Debit, false, JK_Bibliotekax_4.JK_TreeView.Form_StatusTree_Dodaj_Opis_Kolory.Czarny);
+                                                                                                                                                                   , JedenWiersz["invoice_number"]) + ") dla kontrahenta: ", (Interaction.IIf(string.Equals(JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(JedenWiersz["biz_name"], "").ToString().Trim(), ""), "Paragon", JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(JedenWiersz["biz_name"], ""))))), JK_Bibliotekax_4.JK_TreeView.JK_Treenode_poziom.Poziom5, -1, JK_Bibliotekax_4.JK_TreeView.JK_StatusTree_Image.Ikona_Bazy_Debit, false, JK_Bibliotekax_4.JK_TreeView.Form_StatusTree_Dodaj_Opis_Kolory.Czarny);
 
                         JK_ImportVAT_LANRITRO.My.MyProject.Forms.Form1.TSL_Status.Text = Conversions.ToString(Operators.ConcatenateObject(Operators.ConcatenateObject(Operators.ConcatenateObject(Operators.ConcatenateObject(Operators.ConcatenateObject("(" + Conversions.ToString(licznik) + " z " + Conversions.ToString(ilosc) + ") Sumuję zapisy VAT (dokument: "
-                            , JedenWierszRemb["invoice_number"]), ")"), Constants.vbNewLine), " dla kontrahenta: "), (Interaction.IIf(string.Equals(((object)JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(RuntimeHelpers.GetObjectValue(JedenWierszRemb["biz_name"]), "")).ToString().Trim(), ""), "Paragon", RuntimeHelpers.GetObjectValue(JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(RuntimeHelpers.GetObjectValue(JedenWierszRemb["biz_name"]), ""))))));
+                            , JedenWiersz["invoice_number"]), ")"), Constants.vbNewLine), " dla kontrahenta: "), (Interaction.IIf(string.Equals(JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(JedenWiersz["biz_name"], "").ToString().Trim(), ""), "Paragon", JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(JedenWiersz["biz_name"], "")))));
                         JK_ImportVAT_LANRITRO.My.MyProject.Application.DoEvents();
                         // Blank amounts count as 0 instead of failing the whole group. A
                         // non-numeric value is reported, and the row is left out of the sums.
                         try
                         {
-                            double stawka = Conversions.ToDouble(Interaction.IIf(string.Equals(Conversions.ToString(NewLateBinding.LateGet(JedenWierszRemb["vat_rate"], null, "ToString", new object[0], null, null, null)).Replace(".", ",").Trim(), ""), 0, Conversions.ToString(NewLateBinding.LateGet(JedenWierszRemb["vat_rate"], null, "ToString", new object[0], null, null, null)).Replace(".", ",").Trim())) * 100d;
-                            double netto = Conversions.ToDouble(Interaction.IIf(string.Equals(Conversions.ToString(NewLateBinding.LateGet(JedenWierszRemb["net_value"], null, "ToString", new object[0], null, null, null)).Replace(".", ",").Trim(), ""), 0, Conversions.ToString(NewLateBinding.LateGet(JedenWierszRemb["net_value"], null, "ToString", new object[0], null, null, null)).Replace(".", ",").Trim()));
-                            double vat = Conversions.ToDouble(Interaction.IIf(string.Equals(Conversions.ToString(NewLateBinding.LateGet(JedenWierszRemb["vat_value"], null, "ToString", new object[0], null, null, null)).Replace(".", ",").Trim(), ""), 0, Conversions.ToString(NewLateBinding.LateGet(JedenWierszRemb["vat_value"], null, "ToString", new object[0], null, null, null)).Replace(".", ",").Trim()));
+                            double stawka = Conversions.ToDouble(Interaction.IIf(string.Equals(JedenWiersz["vat_rate"].ToString().Replace(".", ",").Trim(), ""), 0, JedenWiersz["vat_rate"].ToString().Replace(".", ",").Trim())) * 100d;
+                            double netto = Conversions.ToDouble(Interaction.IIf(string.Equals(JedenWiersz["net_value"].ToString().Replace(".", ",").Trim(), ""), 0, JedenWiersz["net_value"].ToString().Replace(".", ",").Trim()));
+                            double vat = Conversions.ToDouble(Interaction.IIf(string.Equals(JedenWiersz["vat_value"].ToString().Replace(".", ",").Trim(), ""), 0, JedenWiersz["vat_value"].ToString().Replace(".", ",").Trim()));
                             if (!sumanetto.ContainsKey(stawka))
                             {
                                 sumanetto.Add(stawka, 0d);
@@ -532,7 +526,7 @@ namespace JK_ImportVAT_LANRITRO
                     try
                     {
                         // tworzenie sesji
-                        Module_LogowanieAutomatyczne.JK_OPT_Sesja = RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(Module_LogowanieAutomatyczne.JK_OPT_Login, null, "CreateSession", new object[0], null, null, null));
+                        Module_LogowanieAutomatyczne.JK_OPT_Sesja = NewLateBinding.LateGet(Module_LogowanieAutomatyczne.JK_OPT_Login, null, "CreateSession", new object[0], null, null, null);
 
                         // tworzenie zapisu VAT
                         CDNRVAT.VAT VAT = (CDNRVAT.VAT)NewLateBinding.LateGet(NewLateBinding.LateGet(Module_LogowanieAutomatyczne.JK_OPT_Sesja, null, "CreateObject", new object[] { "CDN.RejestryVat" }, null, null, null), null, "AddNew", new object[0], null, null, null);
